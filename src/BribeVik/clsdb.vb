@@ -164,7 +164,7 @@ Public Class clsdb
     Public Function Gen_MELNOTOR(ByVal Dokumentid As String, ByVal mitarbeiternr As Integer) As String
         Dim oBarcodeetikette As New edokadb.clsBarcodeetikette
         oBarcodeetikette.cpMainConnectionProvider = conn
-        Dim bcknr As Integer
+        Dim bcknr As Long
         Dim oKey As New edokadb.clsMyKey_Tabelle
         oKey.cpMainConnectionProvider = conn
 
@@ -180,10 +180,9 @@ Public Class clsdb
         stryear = Right(stryear, 2)
         tempstr = stryear & tempstr
         tempstr = tempstr & LTrim(Pruefziffer(tempstr))
-        ' CInt throws OverflowException if the ten digits exceed 2147483647, before any row is
-        ' inserted.
-        bcknr = CInt(tempstr)
-        oBarcodeetikette.iBarcodenr = New SqlTypes.SqlInt32(bcknr)
+        ' The ten digits exceed 2147483647 from 2022 on, so they are carried as a 64-bit number.
+        bcknr = CLng(tempstr)
+        oBarcodeetikette.iBarcodenr = New SqlTypes.SqlInt64(bcknr)
         oBarcodeetikette.sDokumentid = New SqlTypes.SqlString(Dokumentid)
         oBarcodeetikette.bAktiv = New SqlTypes.SqlBoolean(True)
         oBarcodeetikette.daErstellt_am = New SqlTypes.SqlDateTime(Now)

@@ -27,7 +27,7 @@ Public Class clsBarcodeetikette
     ''' <summary>
     ''' Key of the row and the only value that Delete and SelectOne send.
     ''' </summary>
-    Private m_iBarcodenr As SqlInt32
+    Private m_iBarcodenr As SqlInt64
     Private m_sDokumentid As SqlString
 
 
@@ -54,8 +54,8 @@ Public Class clsBarcodeetikette
         Try
             ' The key is declared not nullable, while every other input allows NULL.
             sccOneDBCommand.Parameters.Add(New SqlClient.SqlParameter("@ibarcodenr", _
-                            SqlDbType.Int, 4, ParameterDirection.Input, False, _
-                            CType(10, Byte), CType(0, Byte), "", _
+                            SqlDbType.BigInt, 8, ParameterDirection.Input, False, _
+                            CType(19, Byte), CType(0, Byte), "", _
                             DataRowVersion.Proposed, m_iBarcodenr))
             ' With Size 255, a longer string is cut to 255 characters when sent instead of raising
             ' an error.
@@ -143,8 +143,8 @@ Public Class clsBarcodeetikette
         Try
             ' Same parameter set and connection handling as Insert; the key identifies the row.
             sccOneDBCommand.Parameters.Add(New SqlClient.SqlParameter("@ibarcodenr", _
-                            SqlDbType.Int, 4, ParameterDirection.Input, False, _
-                            CType(10, Byte), CType(0, Byte), "", _
+                            SqlDbType.BigInt, 8, ParameterDirection.Input, False, _
+                            CType(19, Byte), CType(0, Byte), "", _
                             DataRowVersion.Proposed, m_iBarcodenr))
             sccOneDBCommand.Parameters.Add(New SqlClient.SqlParameter("@sdokumentid", _
                             SqlDbType.VarChar, 255, ParameterDirection.Input, True, _
@@ -216,8 +216,8 @@ Public Class clsBarcodeetikette
             ' Only the key is sent. The other fields of this object keep their values after the
             ' delete.
             sccOneDBCommand.Parameters.Add(New SqlClient.SqlParameter("@ibarcodenr", _
-                            SqlDbType.Int, 4, ParameterDirection.Input, False, _
-                            CType(10, Byte), CType(0, Byte), "", _
+                            SqlDbType.BigInt, 8, ParameterDirection.Input, False, _
+                            CType(19, Byte), CType(0, Byte), "", _
                             DataRowVersion.Proposed, m_iBarcodenr))
             sccOneDBCommand.Parameters.Add(New SqlClient.SqlParameter("@iErrorCode", _
                             SqlDbType.Int, 4, ParameterDirection.Output, True, _
@@ -265,8 +265,8 @@ Public Class clsBarcodeetikette
         sccOneDBCommand.Connection = m_scoMainConnection
         Try
             sccOneDBCommand.Parameters.Add(New SqlClient.SqlParameter("@ibarcodenr", _
-                            SqlDbType.Int, 4, ParameterDirection.Input, False, _
-                            CType(10, Byte), CType(0, Byte), "", _
+                            SqlDbType.BigInt, 8, ParameterDirection.Input, False, _
+                            CType(19, Byte), CType(0, Byte), "", _
                             DataRowVersion.Proposed, m_iBarcodenr))
 
             sccOneDBCommand.Parameters.Add(New SqlClient.SqlParameter("@iErrorCode", _
@@ -294,7 +294,7 @@ Public Class clsBarcodeetikette
             If dtBarcodeetikette.Rows.Count > 0 Then
                 ' Read without a DBNull check. A NULL key would make the cast throw, and that
                 ' error is wrapped like any other.
-                m_iBarcodenr = CType(dtBarcodeetikette.Rows(0)("barcodenr"), Integer)
+                m_iBarcodenr = CType(dtBarcodeetikette.Rows(0)("barcodenr"), Long)
                 ' Nullable columns map DBNull to the SqlType's Null, so a later Update writes NULL
                 ' back again instead of a default value.
                 If dtBarcodeetikette.Rows(0)("dokumentid") Is DBNull.Value Then
@@ -390,11 +390,11 @@ Public Class clsBarcodeetikette
     End Function
 
 
-    Public Property iBarcodenr() As SqlInt32
+    Public Property iBarcodenr() As SqlInt64
         Get
             Return m_iBarcodenr
         End Get
-        Set(ByVal Value As SqlInt32)
+        Set(ByVal Value As SqlInt64)
             ' The key cannot be cleared through this property. The field can still be Null if it
             ' was never set or loaded.
             If Value.IsNull Then
