@@ -75,6 +75,8 @@ Partial Class frmReport
         '
         Me.ToolStripTextBox2.Name = "ToolStripTextBox2"
         Me.ToolStripTextBox2.Size = New System.Drawing.Size(200, 25)
+        ' Mono sizes a tool strip text box by its text, so the empty box would have no width.
+        Me.ToolStripTextBox2.TextBox.MinimumSize = Me.ToolStripTextBox2.Size
         '
         'ToolStripButton1
         '
