@@ -301,7 +301,7 @@ Friend Class TdsSession
     Private Sub SqlBatch(ByVal abMessage As Byte())
         Dim iHeaders As Integer = BitConverter.ToInt32(abMessage, 0)
         Dim npgCommand As New NpgsqlCommand(Encoding.Unicode.GetString(abMessage, iHeaders, abMessage.Length - iHeaders), m_Pg)
-        Dim iRows As Integer = Execute(npgCommand, &HFD, Nothing)
+        Dim iRows As Integer = Execute(npgCommand, &HFD)
         Done(&HFD, If(iRows < 0, DONE_ERROR, DONE_COUNT), Math.Max(iRows, 0))
     End Sub
 
@@ -332,24 +332,22 @@ Friend Class TdsSession
         End While
 
         Dim npgCommand As New NpgsqlCommand With {.Connection = m_Pg}
-        Dim arguments As IEnumerable(Of RpcParameter)
+        Dim iRows As Integer
         If sProcedure = "sp_executesql" Then
             npgCommand.CommandText = CStr(parameters(0).Value)
-            arguments = parameters.Skip(2)
+            npgCommand.Parameters.AddRange(parameters.Skip(2).Select(Function(p) p.ToNpgsql()).ToArray())
+            iRows = Execute(npgCommand, &HFF)
         Else
-            arguments = parameters.Where(Function(p) Not p.IsOutput)
+            Dim inputs As RpcParameter() = parameters.Where(Function(p) Not p.IsOutput).ToArray()
             npgCommand.CommandText = "select * from " & sProcedure.Replace("[", "").Replace("]", "") & "(" &
-                String.Join(", ", arguments.Select(Function(p) p.Name.TrimStart("@"c) & " => " & p.Name)) & ")"
+                String.Join(", ", inputs.Select(Function(p) p.Name.TrimStart("@"c) & " => " & p.Name)) & ")"
+            npgCommand.Parameters.AddRange(inputs.Select(Function(p) p.ToNpgsql()).ToArray())
+            iRows = CallProcedure(npgCommand, parameters)
         End If
-        For Each parameter As RpcParameter In arguments
-            npgCommand.Parameters.Add(parameter.ToNpgsql())
-        Next
-        Dim outputs As List(Of RpcParameter) = parameters.Where(Function(p) p.IsOutput).ToList()
-        Dim iRows As Integer = Execute(npgCommand, &HFF, outputs)
 
         m_Reply.Write(CByte(&H79))
         m_Reply.Write(0)
-        For Each parameter As RpcParameter In outputs
+        For Each parameter As RpcParameter In parameters.Where(Function(p) p.IsOutput)
             m_Reply.Write(CByte(&HAC))
             m_Reply.Write(CUShort(parameters.IndexOf(parameter)))
             BVarchar(m_Reply, parameter.Name)
@@ -363,26 +361,51 @@ Friend Class TdsSession
     End Sub
 
     ''' <summary>
-    ''' Runs the command on PostgreSQL and writes each result set, closed by a bDoneToken. A result
-    ''' whose columns are named like output parameters gives their values instead. Returns the
-    ''' rows affected, or -1 after an error, which goes to the client as an ERROR token.
+    ''' Calls the function of a stored procedure, in a transaction of its own. Of the one row it
+    ''' returns, the columns named like output parameters give their values, and each refcursor
+    ''' column a result set. An output parameter that it does not set keeps the value sent.
+    ''' Returns the rows affected, or -1 after an error, which goes to the client as an ERROR token.
     ''' </summary>
-    Private Function Execute(ByVal npgCommand As NpgsqlCommand, ByVal bDoneToken As Byte, ByVal outputs As List(Of RpcParameter)) As Integer
+    Private Function CallProcedure(ByVal npgCommand As NpgsqlCommand, ByVal parameters As List(Of RpcParameter)) As Integer
+        Try
+            Using npgTransaction As NpgsqlTransaction = m_Pg.BeginTransaction()
+                Dim cursors As New List(Of String)
+                Using npgReader As NpgsqlDataReader = npgCommand.ExecuteReader()
+                    npgReader.Read()
+                    For i As Integer = 0 To npgReader.FieldCount - 1
+                        Dim sColumn As String = npgReader.GetName(i)
+                        If npgReader.GetDataTypeName(i) = "refcursor" Then
+                            cursors.Add(npgReader.GetString(i))
+                        Else
+                            For Each parameter As RpcParameter In parameters.Where(Function(p) p.IsOutput AndAlso p.Name.TrimStart("@"c).ToLower() = sColumn)
+                                parameter.Value = npgReader.GetValue(i)
+                            Next
+                        End If
+                    Next
+                End Using
+                Dim iRows As Integer = 0
+                For Each sCursor As String In cursors
+                    iRows = Execute(New NpgsqlCommand("fetch all from """ & sCursor & """", m_Pg), &HFF)
+                Next
+                npgTransaction.Commit()
+                Return iRows
+            End Using
+        Catch ex As Exception
+            WriteError(ex.Message)
+            Return -1
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Runs the command on PostgreSQL and writes each result set, closed by a bDoneToken. Returns
+    ''' the rows affected, or -1 after an error, which goes to the client as an ERROR token.
+    ''' </summary>
+    Private Function Execute(ByVal npgCommand As NpgsqlCommand, ByVal bDoneToken As Byte) As Integer
         Try
             Using npgReader As NpgsqlDataReader = npgCommand.ExecuteReader()
                 Do
                     If npgReader.FieldCount = 0 Then Continue Do
                     Dim asNames As String() = Enumerable.Range(0, npgReader.FieldCount).Select(Function(i) npgReader.GetName(i)).ToArray()
-                    If outputs IsNot Nothing AndAlso outputs.Any(Function(p) asNames.Contains(p.Name.TrimStart("@"c).ToLower())) Then
-                        If npgReader.Read() Then
-                            For Each parameter As RpcParameter In outputs
-                                Dim iColumn As Integer = Array.IndexOf(asNames, parameter.Name.TrimStart("@"c).ToLower())
-                                If iColumn >= 0 Then parameter.Value = npgReader.GetValue(iColumn)
-                            Next
-                        End If
-                        Continue Do
-                    End If
-
                     Dim types As TdsType() = Enumerable.Range(0, npgReader.FieldCount).Select(Function(i) TdsType.ForColumn(npgReader.GetFieldType(i))).ToArray()
                     m_Reply.Write(CByte(&H81))
                     m_Reply.Write(CUShort(types.Length))

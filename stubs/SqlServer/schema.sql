@@ -1,6 +1,7 @@
 -- The database of the SQL Server stand-in, loaded into PostgreSQL by start.sh: the tables the
--- program uses, its stored procedures as functions in schema dbo (each called by name, with its
--- input parameters; OUT parameters give the procedure's output parameters), and sample rows.
+-- program uses, its stored procedures as functions in schema dbo, and sample rows. The stand-in
+-- calls a procedure's function with the input parameters by name; its OUT parameters named like
+-- the procedure's output parameters give their values, and an OUT refcursor a result set.
 
 -- What the given T-SQL needs: + joins strings, a bit column compares with 1.
 create function textplus(text, text) returns text language sql immutable as 'select $1 || $2';
@@ -33,10 +34,10 @@ create function dbo.pr_barcodeetikette_Update(ibarcodenr bigint, sdokumentid var
 create function dbo.pr_barcodeetikette_Delete(ibarcodenr bigint, out ierrorcode integer) language sql as $$
     delete from barcodeetikette where barcodenr = ibarcodenr;
     select 0 $$;
-create function dbo.pr_barcodeetikette_SelectOne(ibarcodenr bigint) returns setof barcodeetikette language sql as $$
-    select * from barcodeetikette where barcodenr = ibarcodenr $$;
-create function dbo.pr_barcodeetikette_SelectAll() returns setof barcodeetikette language sql as $$
-    select * from barcodeetikette order by barcodenr $$;
+create function dbo.pr_barcodeetikette_SelectOne(ibarcodenr bigint, out ierrorcode integer, out rs refcursor) language plpgsql as $$
+    begin open rs for select * from barcodeetikette where barcodenr = ibarcodenr; ierrorcode := 0; end $$;
+create function dbo.pr_barcodeetikette_SelectAll(out ierrorcode integer, out rs refcursor) language plpgsql as $$
+    begin open rs for select * from barcodeetikette order by barcodenr; ierrorcode := 0; end $$;
 
 create function dbo.pr_key_tabelle_Insert(ikeynr integer, sbeschreibung varchar, ikey_wert integer, imandantnr integer,
     baktiv boolean, daerstellt_am timestamp, damutiert_am timestamp, imutierer integer, out ierrorcode integer) language sql as $$
@@ -50,20 +51,19 @@ create function dbo.pr_key_tabelle_Update(ikeynr integer, sbeschreibung varchar,
 create function dbo.pr_key_tabelle_Delete(ikeynr integer, out ierrorcode integer) language sql as $$
     delete from key_tabelle where keynr = ikeynr;
     select 0 $$;
-create function dbo.pr_key_tabelle_SelectOne(ikeynr integer) returns setof key_tabelle language sql as $$
-    select * from key_tabelle where keynr = ikeynr $$;
-create function dbo.pr_key_tabelle_SelectAll() returns setof key_tabelle language sql as $$
-    select * from key_tabelle order by keynr $$;
+create function dbo.pr_key_tabelle_SelectOne(ikeynr integer, out ierrorcode integer, out rs refcursor) language plpgsql as $$
+    begin open rs for select * from key_tabelle where keynr = ikeynr; ierrorcode := 0; end $$;
+create function dbo.pr_key_tabelle_SelectAll(out ierrorcode integer, out rs refcursor) language plpgsql as $$
+    begin open rs for select * from key_tabelle order by keynr; ierrorcode := 0; end $$;
 
 create function dbo.pr_Dokument_DOCM_Script_Insert(sdokumentid varchar, sscript varchar, daerstellt_am timestamp,
     out inreintrag integer, out ierrorcode integer) language sql as $$
     insert into dokument_docm_script (dokumentid, script, erstellt_am) values (sdokumentid, sscript, daerstellt_am)
     returning nreintrag, 0 $$;
-create function dbo.pr_Dokument_DOCM_Script_SelectOneWNrEintragLogic(inreintrag integer) returns setof dokument_docm_script
-    language sql as $$
-    select * from dokument_docm_script where nreintrag = inreintrag $$;
-create function dbo.pr_Dokument_DOCM_Script_SelectAll() returns setof dokument_docm_script language sql as $$
-    select * from dokument_docm_script order by nreintrag $$;
+create function dbo.pr_Dokument_DOCM_Script_SelectOneWNrEintragLogic(inreintrag integer, out ierrorcode integer, out rs refcursor) language plpgsql as $$
+    begin open rs for select * from dokument_docm_script where nreintrag = inreintrag; ierrorcode := 0; end $$;
+create function dbo.pr_Dokument_DOCM_Script_SelectAll(out ierrorcode integer, out rs refcursor) language plpgsql as $$
+    begin open rs for select * from dokument_docm_script order by nreintrag; ierrorcode := 0; end $$;
 
 insert into mitarbeiter values (1, 'Muster', 'Hans', 'TG0001', true), (2, 'Beispiel', 'Anna', 'TG0002', true),
     (3, 'Frueher', 'Otto', 'TG0003', false);

@@ -10,7 +10,7 @@ data=/tmp/bribevik-standin
 as_postgres() { if [ "$(id -u)" = 0 ]; then runuser -u postgres -- "$@"; else "$@"; fi; }
 
 pkill -f SqlServerStandIn.dll || true
-[ -f "$data/pg/postmaster.pid" ] && as_postgres "$pgbin/pg_ctl" -D "$data/pg" -m immediate stop || true
+[ -f "$data/pg/postmaster.pid" ] && as_postgres "$pgbin/pg_ctl" -D "$data/pg" -m immediate stop >/dev/null || true
 rm -rf "$data" && mkdir -p "$data/pg"
 [ "$(id -u)" = 0 ] && chown -R postgres "$data"
 as_postgres "$pgbin/initdb" -D "$data/pg" -A trust -U postgres >/dev/null

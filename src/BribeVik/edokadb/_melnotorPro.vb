@@ -137,7 +137,7 @@ Namespace BribeVik.edokadb
                 ' Fill leaves it open and Finally closes it.
                 sdaSelNrEintragLogic.Fill(resultTable)
 
-                m_iNrEintrag = New SqlTypes.SqlInt32(CType(scmSelNrEintragLogic.Parameters("@iNrEintrag").Value, Integer))
+                m_iNrEintrag = New SqlTypes.SqlInt32(CType(CType(scmSelNrEintragLogic.Parameters("@iNrEintrag").Value, SqlTypes.SqlInt32), Integer))
                 m_iErrorCode = New SqlTypes.SqlInt32(CType(CType(scmSelNrEintragLogic.Parameters("@iErrorCode").Value, SqlTypes.SqlInt32), Integer))
                 If Not m_iErrorCode.Equals(New SqlTypes.SqlInt32(0)) Then
                     Throw New Exception("Stored Procedure 'pr_Dokument_DOCM_Script_SelectOneWNrEintragLogic' reported the ErrorCode: " & m_iErrorCode.ToString)
