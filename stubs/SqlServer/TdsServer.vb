@@ -235,7 +235,6 @@ Friend Class TdsSession
             Loop
         Catch ex As IOException
             ' The client closed the connection.
-        Catch ex As EndOfStreamException
         Finally
             m_Pg.Dispose()
             m_Client.Close()
@@ -267,14 +266,12 @@ Friend Class TdsSession
         Dim bPacket As Byte = 1
         Do
             Dim iData As Integer = Math.Min(PacketSize - 8, abReply.Length - iOffset)
-            Dim bLast As Boolean = iOffset + iData = abReply.Length
             Dim iLength As Integer = iData + 8
-            m_Stream.Write({&H4, CByte(If(bLast, 1, 0)), CByte(iLength >> 8), CByte(iLength And &HFF), 0, 0, bPacket, 0})
+            m_Stream.Write({&H4, CByte(If(iOffset + iData = abReply.Length, 1, 0)), CByte(iLength >> 8), CByte(iLength And &HFF), 0, 0, bPacket, 0})
             m_Stream.Write(abReply, iOffset, iData)
             iOffset += iData
             bPacket = CByte((bPacket + 1) And &HFF)
-            If bLast Then Exit Do
-        Loop
+        Loop Until iOffset = abReply.Length
     End Sub
 
     Private Sub PreLogin()
@@ -301,8 +298,7 @@ Friend Class TdsSession
     Private Sub SqlBatch(ByVal abMessage As Byte())
         Dim iHeaders As Integer = BitConverter.ToInt32(abMessage, 0)
         Dim npgCommand As New NpgsqlCommand(Encoding.Unicode.GetString(abMessage, iHeaders, abMessage.Length - iHeaders), m_Pg)
-        Dim iRows As Integer = Execute(npgCommand, &HFD)
-        Done(&HFD, If(iRows < 0, DONE_ERROR, DONE_COUNT), Math.Max(iRows, 0))
+        Done(&HFD, DONE_COUNT, Execute(npgCommand, &HFD))
     End Sub
 
     ''' <summary>
@@ -333,17 +329,22 @@ Friend Class TdsSession
 
         Dim npgCommand As New NpgsqlCommand With {.Connection = m_Pg}
         Dim iRows As Integer
-        If sProcedure = "sp_executesql" Then
-            npgCommand.CommandText = CStr(parameters(0).Value)
-            npgCommand.Parameters.AddRange(parameters.Skip(2).Select(Function(p) p.ToNpgsql()).ToArray())
-            iRows = Execute(npgCommand, &HFF)
-        Else
-            Dim inputs As RpcParameter() = parameters.Where(Function(p) Not p.IsOutput).ToArray()
-            npgCommand.CommandText = "select * from " & sProcedure.Replace("[", "").Replace("]", "") & "(" &
-                String.Join(", ", inputs.Select(Function(p) p.Name.TrimStart("@"c) & " => " & p.Name)) & ")"
-            npgCommand.Parameters.AddRange(inputs.Select(Function(p) p.ToNpgsql()).ToArray())
-            iRows = CallProcedure(npgCommand, parameters)
-        End If
+        Try
+            If sProcedure = "sp_executesql" Then
+                npgCommand.CommandText = CStr(parameters(0).Value)
+                npgCommand.Parameters.AddRange(parameters.Skip(2).Select(Function(p) p.ToNpgsql()).ToArray())
+                iRows = Execute(npgCommand, &HFF)
+            Else
+                Dim inputs As RpcParameter() = parameters.Where(Function(p) Not p.IsOutput).ToArray()
+                npgCommand.CommandText = "select * from " & sProcedure.Replace("[", "").Replace("]", "") & "(" &
+                    String.Join(", ", inputs.Select(Function(p) p.Name.TrimStart("@"c) & " => " & p.Name)) & ")"
+                npgCommand.Parameters.AddRange(inputs.Select(Function(p) p.ToNpgsql()).ToArray())
+                iRows = CallProcedure(npgCommand, parameters)
+            End If
+        Catch ex As Exception
+            WriteError(ex.Message)
+            iRows = -1
+        End Try
 
         m_Reply.Write(CByte(&H79))
         m_Reply.Write(0)
@@ -364,74 +365,63 @@ Friend Class TdsSession
     ''' Calls the function of a stored procedure, in a transaction of its own. Of the one row it
     ''' returns, the columns named like output parameters give their values, and each refcursor
     ''' column a result set. An output parameter that it does not set keeps the value sent.
-    ''' Returns the rows affected, or -1 after an error, which goes to the client as an ERROR token.
+    ''' Returns the rows of the last result set.
     ''' </summary>
     Private Function CallProcedure(ByVal npgCommand As NpgsqlCommand, ByVal parameters As List(Of RpcParameter)) As Integer
-        Try
-            Using npgTransaction As NpgsqlTransaction = m_Pg.BeginTransaction()
-                Dim cursors As New List(Of String)
-                Using npgReader As NpgsqlDataReader = npgCommand.ExecuteReader()
-                    npgReader.Read()
-                    For i As Integer = 0 To npgReader.FieldCount - 1
-                        Dim sColumn As String = npgReader.GetName(i)
-                        If npgReader.GetDataTypeName(i) = "refcursor" Then
-                            cursors.Add(npgReader.GetString(i))
-                        Else
-                            For Each parameter As RpcParameter In parameters.Where(Function(p) p.IsOutput AndAlso p.Name.TrimStart("@"c).ToLower() = sColumn)
-                                parameter.Value = npgReader.GetValue(i)
-                            Next
-                        End If
-                    Next
-                End Using
-                Dim iRows As Integer = 0
-                For Each sCursor As String In cursors
-                    iRows = Execute(New NpgsqlCommand("fetch all from """ & sCursor & """", m_Pg), &HFF)
+        Using npgTransaction As NpgsqlTransaction = m_Pg.BeginTransaction()
+            Dim cursors As New List(Of String)
+            Using npgReader As NpgsqlDataReader = npgCommand.ExecuteReader()
+                npgReader.Read()
+                For i As Integer = 0 To npgReader.FieldCount - 1
+                    Dim sColumn As String = npgReader.GetName(i)
+                    If npgReader.GetDataTypeName(i) = "refcursor" Then
+                        cursors.Add(npgReader.GetString(i))
+                    Else
+                        For Each parameter As RpcParameter In parameters.Where(Function(p) p.IsOutput AndAlso p.Name.TrimStart("@"c).ToLower() = sColumn)
+                            parameter.Value = npgReader.GetValue(i)
+                        Next
+                    End If
                 Next
-                npgTransaction.Commit()
-                Return iRows
             End Using
-        Catch ex As Exception
-            WriteError(ex.Message)
-            Return -1
-        End Try
+            Dim iRows As Integer = 0
+            For Each sCursor As String In cursors
+                iRows = Execute(New NpgsqlCommand("fetch all from """ & sCursor & """", m_Pg), &HFF)
+            Next
+            npgTransaction.Commit()
+            Return iRows
+        End Using
     End Function
 
     ''' <summary>
     ''' Runs the command on PostgreSQL and writes each result set, closed by a bDoneToken. Returns
-    ''' the rows affected, or -1 after an error, which goes to the client as an ERROR token.
+    ''' the rows affected.
     ''' </summary>
     Private Function Execute(ByVal npgCommand As NpgsqlCommand, ByVal bDoneToken As Byte) As Integer
-        Try
-            Using npgReader As NpgsqlDataReader = npgCommand.ExecuteReader()
-                Do
-                    If npgReader.FieldCount = 0 Then Continue Do
-                    Dim asNames As String() = Enumerable.Range(0, npgReader.FieldCount).Select(Function(i) npgReader.GetName(i)).ToArray()
-                    Dim types As TdsType() = Enumerable.Range(0, npgReader.FieldCount).Select(Function(i) TdsType.ForColumn(npgReader.GetFieldType(i))).ToArray()
-                    m_Reply.Write(CByte(&H81))
-                    m_Reply.Write(CUShort(types.Length))
+        Using npgReader As NpgsqlDataReader = npgCommand.ExecuteReader()
+            Do
+                If npgReader.FieldCount = 0 Then Continue Do
+                Dim types As TdsType() = Enumerable.Range(0, npgReader.FieldCount).Select(Function(i) TdsType.ForColumn(npgReader.GetFieldType(i))).ToArray()
+                m_Reply.Write(CByte(&H81))
+                m_Reply.Write(CUShort(types.Length))
+                For i As Integer = 0 To types.Length - 1
+                    m_Reply.Write(0)
+                    m_Reply.Write(CUShort(1))
+                    types(i).Write(m_Reply)
+                    BVarchar(m_Reply, npgReader.GetName(i))
+                Next
+                Dim iCount As Integer = 0
+                While npgReader.Read()
+                    m_Reply.Write(CByte(&HD1))
                     For i As Integer = 0 To types.Length - 1
-                        m_Reply.Write(0)
-                        m_Reply.Write(CUShort(1))
-                        types(i).Write(m_Reply)
-                        BVarchar(m_Reply, asNames(i))
+                        types(i).WriteValue(m_Reply, npgReader.GetValue(i))
                     Next
-                    Dim iCount As Integer = 0
-                    While npgReader.Read()
-                        m_Reply.Write(CByte(&HD1))
-                        For i As Integer = 0 To types.Length - 1
-                            types(i).WriteValue(m_Reply, npgReader.GetValue(i))
-                        Next
-                        iCount += 1
-                    End While
-                    Done(bDoneToken, DONE_MORE Or DONE_COUNT, iCount)
-                Loop While npgReader.NextResult()
-                npgReader.Close()
-                Return Math.Max(npgReader.RecordsAffected, 0)
-            End Using
-        Catch ex As Exception
-            WriteError(ex.Message)
-            Return -1
-        End Try
+                    iCount += 1
+                End While
+                Done(bDoneToken, DONE_MORE Or DONE_COUNT, iCount)
+            Loop While npgReader.NextResult()
+            npgReader.Close()
+            Return Math.Max(npgReader.RecordsAffected, 0)
+        End Using
     End Function
 
     Private Sub WriteError(ByVal sMessage As String)

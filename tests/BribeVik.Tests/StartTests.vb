@@ -1,5 +1,4 @@
 Imports System.Diagnostics
-Imports System.IO
 
 ''' <summary>
 ''' App.exe run as the README starts it.
@@ -12,16 +11,24 @@ Public Class StartTests
         Return Process.Start(psi)
     End Function
 
+    ''' <summary>
+    ''' Runs App.exe to its end; returns its exit code and what it printed.
+    ''' </summary>
+    Private Shared Function RunApp(ByVal sArguments As String, ByRef sOutput As String) As Integer
+        Dim app As Process = StartApp(sArguments)
+        sOutput = app.StandardOutput.ReadToEnd()
+        app.WaitForExit()
+        Return app.ExitCode
+    End Function
+
     Private Shared Function Etiketten() As Integer
         Return New clsBarcodeetikette With {.sConnectionString = New clsdb().Connectionstring}.SelectAll().Rows.Count
     End Function
 
     <Fact>
     Public Sub WithoutArguments_PrintsTheUsageAndTheActiveEmployees()
-        Dim app As Process = StartApp("")
-        Dim sOutput As String = app.StandardOutput.ReadToEnd()
-        app.WaitForExit()
-        Assert.Equal(0, app.ExitCode)
+        Dim sOutput As String = Nothing
+        Assert.Equal(0, RunApp("", sOutput))
         Assert.Contains("Aufruf: App.exe <Mitarbeiternr> <Partnernr> <Dokumenttypnr> <Anzahl>", sOutput)
         Assert.Contains("1" & vbTab & "Muster Hans, TG0001", sOutput)
         Assert.DoesNotContain("Frueher", sOutput)
@@ -29,10 +36,8 @@ Public Class StartTests
 
     <Fact>
     Public Sub UnknownPartner_EndsWithAnError()
-        Dim app As Process = StartApp("1 999999 10 1")
-        Dim sOutput As String = app.StandardOutput.ReadToEnd()
-        app.WaitForExit()
-        Assert.Equal(1, app.ExitCode)
+        Dim sOutput As String = Nothing
+        Assert.Equal(1, RunApp("1 999999 10 1", sOutput))
         Assert.Contains("Partner 999999 nicht gefunden", sOutput)
     End Sub
 
