@@ -30,7 +30,7 @@ Public Class clsdb
         Get_Mitarbieter = dsDaten.Tables(0)
     End Function
     Public Function CheckPartner(ByVal Partnernr As String) As Boolean
-        Dim temp As String
+        Dim temp As String = Nothing
         Try
             ' Dots and hyphens are stripped, so "12.345-6" is looked up as "123456".
             temp = Get_Num_Value(Partnernr)
@@ -43,12 +43,14 @@ Public Class clsdb
             Else
                 Return True
             End If
-        Catch ex As Exception
+        Catch ex As Exception When Not IsNumeric(temp)
+            ' An input that is no number counts as not found; any other error, such as an
+            ' unreachable database, goes to the caller.
             Return False
         End Try
     End Function
     Public Function CheckDokumenttyp(ByVal Dokumenttypnr As String) As Boolean
-        Dim temp As String
+        Dim temp As String = Nothing
         Try
             temp = Get_Num_Value(Dokumenttypnr)
             dsDaten.Tables.Clear()
@@ -60,7 +62,9 @@ Public Class clsdb
             Else
                 Return True
             End If
-        Catch ex As Exception
+        Catch ex As Exception When Not IsNumeric(temp)
+            ' An input that is no number counts as not found; any other error, such as an
+            ' unreachable database, goes to the caller.
             Return False
         End Try
     End Function
@@ -76,7 +80,13 @@ Public Class clsdb
         Dim oKey As New edokadb.clsMyKey_Tabelle
         oKey.cpMainConnectionProvider = conn
         conn.OpenConnection()
-        Dim LastKey As Long = oKey.get_dbkey("dokument")
+        Dim LastKey As Long
+        Try
+            LastKey = oKey.get_dbkey("dokument")
+        Catch
+            conn.CloseConnection(False)
+            Throw
+        End Try
         conn.CloseConnection(True)
 
         ' ZUSAMMENSETZEN DOKUMENTENNUMMER
@@ -190,7 +200,12 @@ Public Class clsdb
         oBarcodeetikette.iMandantnr = New SqlTypes.SqlInt32(1)
         oBarcodeetikette.iMutierer = New SqlTypes.SqlInt32(mitarbeiternr)
         conn.OpenConnection()
-        oBarcodeetikette.Insert()
+        Try
+            oBarcodeetikette.Insert()
+        Catch
+            conn.CloseConnection(False)
+            Throw
+        End Try
         conn.CloseConnection(True)
         Gen_MELNOTOR = tempstr.ToString
 
