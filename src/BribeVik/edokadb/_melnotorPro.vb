@@ -1,5 +1,4 @@
 Imports BribeVik.edokadb
-Imports Interfaces.Interfaces
 
 Namespace BribeVik.edokadb
     ''' <summary>
