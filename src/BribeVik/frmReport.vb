@@ -15,7 +15,6 @@ Public Class frmReport
     Private II As Integer
     Private Sum As Long
 
-    Private barcodeout As Object
     Private CheckSum As Integer
     Public Property DS As DataSet
         Get
@@ -55,14 +54,14 @@ Public Class frmReport
     ''' and shown in previewControl1. DS must hold a first table with a "melnotor" column.
     ''' </summary>
     Public Sub Show_Report(Typ As Integer, Vorschau As Boolean)
-        Dim ds09 As DataSet = New DataSet
+        Dim dsReport As DataSet = New DataSet
         ' The table is copied, so adding the Bar25 column leaves DS unchanged.
-        ds09.Tables.Add(DS.Tables(0).Copy())
-        ds09.Tables(0).Columns.Add("Bar25")
+        dsReport.Tables.Add(DS.Tables(0).Copy())
+        dsReport.Tables(0).Columns.Add("Bar25")
 
 
-        For Each row09 As DataRow In ds09.Tables(0).Rows
-            row09("Bar25") = Bar25I(row09("melnotor").ToString)
+        For Each rowReport As DataRow In dsReport.Tables(0).Rows
+            rowReport("Bar25") = Bar25I(rowReport("melnotor").ToString)
         Next
 
         ReportDir = Application.StartupPath & "\Report"
@@ -71,25 +70,25 @@ Public Class frmReport
             ReportName = "Report1.frx"
         End If
         If Typ = 2 Then ReportName = "Report2.frx"
-        Dim report09 As Report = New Report()
+        Dim oReport As Report = New Report()
         ' A layout that is missing or fails to load, including any Typ other than 1 or 2, falls
         ' back to empty.frx.
         Try
-            report09.Load(ReportDir & "\" & ReportName)
+            oReport.Load(ReportDir & "\" & ReportName)
         Catch
-            report09.Load(ReportDir & "\empty.frx")
+            oReport.Load(ReportDir & "\empty.frx")
         End Try
-        If Typ = 1 Then report09.SetParameterValue("Deckblatt-Titel", ToolStripTextBox2.Text)
+        If Typ = 1 Then oReport.SetParameterValue("Deckblatt-Titel", ToolStripTextBox2.Text)
 
 
-        report09.Preview = previewControl1
-        report09.RegisterData(ds09)
-        report09.GetDataSource(ds09.Tables(0).TableName).Enabled = True
+        oReport.Preview = previewControl1
+        oReport.RegisterData(dsReport)
+        oReport.GetDataSource(dsReport.Tables(0).TableName).Enabled = True
         If Vorschau = True Then
-            report09.Design()
+            oReport.Design()
         Else
-            report09.Prepare()
-            report09.ShowPrepared()
+            oReport.Prepare()
+            oReport.ShowPrepared()
         End If
     End Sub
     ''' <summary>
@@ -121,8 +120,7 @@ Public Class frmReport
             End If
         Next
 
-        barcodeout = "{" & BarTextOut & "} "
-        Return barcodeout
+        Return "{" & BarTextOut & "} "
 
     End Function
 
