@@ -56,7 +56,7 @@ Public Class clsdb
             dsDaten.Tables.Clear()
             daDaten = New SqlClient.SqlDataAdapter("Select count(*) from Dokumenttyp where aktiv=1 and dokumenttypnr=@nr", Connectionstring)
             daDaten.SelectCommand.Parameters.AddWithValue("@nr", temp)
-            daDaten.Fill(dsDaten, "Partner")
+            daDaten.Fill(dsDaten, "Dokumenttyp")
             If dsDaten.Tables(0).Rows.Count = 0 OrElse CInt(dsDaten.Tables(0).Rows(0)(0)) = 0 Then
                 Return False
             Else
@@ -207,7 +207,7 @@ Public Class clsdb
             Throw
         End Try
         conn.CloseConnection(True)
-        Gen_MELNOTOR = tempstr.ToString
+        Gen_MELNOTOR = tempstr
 
     End Function
 
